@@ -53,7 +53,8 @@ Public Class PacMan
         ' a record. This keeps the loop returning to check EndFlag.
         If numRead = 1 Then
             ' Read necessary records
-            If records.KeyEvent.bKeyDown <> 0 AndAlso _
+            If records.EventType = KEY_EVENT AndAlso _
+                records.KeyEvent.bKeyDown <> 0 AndAlso _
                 Not HasControlKey(records.KeyEvent.dwControlKeyState) AndAlso _
                 records.KeyEvent.uChar <> ControlChars.NullChar Then
                 ShowChar(records.KeyEvent.uChar)
