@@ -33,7 +33,7 @@ Public Class GnNumber
     ''' </summary>
     Private Shared Function GenerateAsString(ByVal length As Integer) As String
         Dim Arr(0 To 10) As Char
-        Dim I, J, K As Integer
+        Dim I, J As Integer
         Dim Tmp As Char
         Dim Result As String
 
