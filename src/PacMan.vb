@@ -18,7 +18,7 @@ Public Class PacMan
 
     Public Sub GoPacMan()
         Dim Handle As IntPtr
-        Dim isSignaled As Integer
+        Dim waitResult As Integer
 
         Handle = GetStdHandle(STD_INPUT_HANDLE)
         If Handle.Equals(NativeMethods.INVALID_HANDLE_VALUE) Then
@@ -28,8 +28,8 @@ Public Class PacMan
         Do While Not EndFlag
             ' The one second timeout bounds how long a change to EndFlag goes unnoticed. The read
             ' runs both after a timeout and after a signal.
-            isSignaled = WaitForSingleObject(Handle, 1 * 1000) ' 1 sec
-            If isSignaled = WAIT_FAILED Then
+            waitResult = WaitForSingleObject(Handle, 1 * 1000) ' 1 sec
+            If waitResult = WAIT_FAILED Then
                 Throw New Win32Exception() ' passes last win32 error code.
             End If
 
